@@ -91,7 +91,7 @@ Public Class frmDatabaseConfigurator
     Private Sub btnProtocolloTCP_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnProtocolloTCP.Click
         Try
             Dim server As New Microsoft.SqlServer.Management.Smo.Wmi.ManagedComputer(My.Computer.Name)
-            server.ConnectionSettings.ProviderArchitecture = ProviderArchitecture.SixtyFourBit
+            server.ConnectionSettings.ProviderArchitecture = ProviderArchitecture.Use64bit
 
             Dim instance As ServerInstance
             ' Every local instance with a Tcp protocol is changed, and one message is shown per
@@ -128,7 +128,7 @@ Public Class frmDatabaseConfigurator
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
             Dim server As New Microsoft.SqlServer.Management.Smo.Wmi.ManagedComputer(My.Computer.Name)
-            server.ConnectionSettings.ProviderArchitecture = ProviderArchitecture.SixtyFourBit
+            server.ConnectionSettings.ProviderArchitecture = ProviderArchitecture.Use64bit
 
             Dim instance As ServerInstance
             For Each instance In server.ServerInstances
