@@ -21,7 +21,7 @@ Public Class Win32API
                                     String.Empty, _
                                     m_sbExecutablePath)
         ' Shell results above 32 mean success; 32 and below are error codes.
-        If (m_lResult >= 32) Then
+        If (m_lResult > 32) Then
             m_strReturnString = m_sbExecutablePath.ToString()
         Else
             m_strReturnString = String.Format("Error: ({0})", m_lResult)

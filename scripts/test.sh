@@ -1,0 +1,19 @@
+#!/usr/bin/env bash
+# The test command: installs what is needed (Debian packages, NuGet restore), builds both programs,
+# the stand-ins and the tests, starts the stand-ins and a display, and runs the xunit tests under Mono.
+set -eo pipefail
+source "$(dirname "$0")/env.sh"
+build
+start_standins
+trap '[ ${#STARTED[@]} -eq 0 ] || kill "${STARTED[@]}" 2>/dev/null' EXIT
+# The runner is copied beside the tests so that Application.StartupPath is the tests' own folder.
+cp "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48/* "$ROOT/tests/bin/"
+cd "$ROOT/tests/bin"
+status=0
+mono xunit.console.exe Tests.dll -parallel none -noappdomain -xml "$RUN/results.xml" || status=$?
+python3 - "$RUN/results.xml" <<'PY'
+import sys, xml.etree.ElementTree as ET
+a = ET.parse(sys.argv[1]).getroot().find('assembly')
+print(f"Tests: {a.get('passed')} passed, {int(a.get('failed')) + int(a.get('errors', 0))} failed, {a.get('skipped')} skipped")
+PY
+exit $status
