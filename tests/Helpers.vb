@@ -12,14 +12,16 @@ Public Module Helpers
 
     ''' <summary>
     ''' Runs action on this thread; a timer records the text of every message box it opens and closes
-    ''' it, and calls onTick, if given, at each tick. onMessage, if given, sees every window message
-    ''' dispatched meanwhile. After a minute every window is closed, so that no test hangs.
+    ''' it, and calls onTick, if given, at each tick. onCallback, if given, runs on this thread just
+    ''' before each callback posted to it meanwhile, such as a download's progress and completion.
+    ''' After a minute every window is closed, so that no test hangs.
     ''' </summary>
-    Public Function Run(action As Action, Optional onTick As Action = Nothing, Optional onMessage As Action = Nothing) As List(Of String)
+    Public Function Run(action As Action, Optional onTick As Action = Nothing, Optional onCallback As Action = Nothing) As List(Of String)
         Dim messages As New List(Of String)
         Dim limit As Date = Date.Now.AddMinutes(1)
-        Dim watcher As New MessageWatcher With {.OnMessage = onMessage}
-        Application.AddMessageFilter(watcher)
+        Dim previous As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+        WindowsFormsSynchronizationContext.AutoInstall = False
+        Threading.SynchronizationContext.SetSynchronizationContext(New WatchingContext With {.OnCallback = onCallback})
         Using timer As New Timer() With {.Interval = 100}
             AddHandler timer.Tick, Sub()
                                        If onTick IsNot Nothing Then onTick()
@@ -37,19 +39,23 @@ Public Module Helpers
             Try
                 action()
             Finally
-                Application.RemoveMessageFilter(watcher)
+                Threading.SynchronizationContext.SetSynchronizationContext(previous)
+                WindowsFormsSynchronizationContext.AutoInstall = True
             End Try
         End Using
         Return messages
     End Function
 
-    Private Class MessageWatcher
-        Implements IMessageFilter
-        Public OnMessage As Action
-        Public Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
-            If OnMessage IsNot Nothing Then OnMessage()
-            Return False
-        End Function
+    Private Class WatchingContext
+        Inherits Threading.SynchronizationContext
+        Public OnCallback As Action
+        Private ReadOnly windows As New WindowsFormsSynchronizationContext()
+        Public Overrides Sub Post(callback As Threading.SendOrPostCallback, state As Object)
+            windows.Post(Sub(s)
+                            If OnCallback IsNot Nothing Then OnCallback()
+                            callback(s)
+                        End Sub, state)
+        End Sub
     End Class
 
     ''' <summary>

@@ -10,10 +10,11 @@ Public Class InstallerWindowTests
     Public Sub StartShowsTheWindowAndChiudiClosesIt()
         Dim shown As frmSetupServer = Nothing
         Dim wasVisible As Boolean = False
+        Dim before As List(Of frmSetupServer) = Application.OpenForms.OfType(Of frmSetupServer)().ToList()
         Run(AddressOf FunzioniComuni.Main,
             Sub()
                 If shown IsNot Nothing Then Return
-                shown = Application.OpenForms.OfType(Of frmSetupServer)().FirstOrDefault()
+                shown = Application.OpenForms.OfType(Of frmSetupServer)().Except(before).FirstOrDefault()
                 If shown Is Nothing Then Return
                 wasVisible = shown.Visible
                 Find(Of Button)(shown, "btnChiudi").PerformClick()
