@@ -341,10 +341,13 @@ Public Class Session
     End Sub
 
     ''' <summary>
-    ''' The value of a captured name or literal, with its doubled ]] or '' made single.
+    ''' The value of a captured literal with its doubled '' made single, or of a captured name with its
+    ''' doubled ]] made single: a literal is the capture that follows a quote.
     ''' </summary>
     Private Shared Function Name(m As Match, group As String) As String
-        Return m.Groups(group).Value.Replace("]]", "]").Replace("''", "'")
+        Dim capture As Group = m.Groups(group)
+        If m.Value(capture.Index - m.Index - 1) = "'"c Then Return capture.Value.Replace("''", "'")
+        Return capture.Value.Replace("]]", "]")
     End Function
 
     Private Function RequireLogin(login As String) As Boolean
