@@ -279,15 +279,7 @@ Public Class Session
         End If
         m = Regex.Match(text, "^SELECT\s+\*\s+FROM\s+sys\.Tables\s*;?$", Opts)
         If m.Success Then
-            Using con As SqliteConnection = OpenDatabase()
-                Using cmd As New SqliteCommand("SELECT name FROM sqlite_master WHERE type = 'table'", con), reader As SqliteDataReader = cmd.ExecuteReader()
-                    Dim rows As New List(Of Object())
-                    While reader.Read()
-                        rows.Add({reader.GetString(0)})
-                    End While
-                    ResultSet({"name"}, rows)
-                End Using
-            End Using
+            RunSqlite("SELECT name FROM sqlite_master WHERE type = 'table'")
             Done(0, 0)
             Return
         End If
