@@ -118,6 +118,44 @@ Public Class DownloadTests
     End Sub
 
     <Fact>
+    Public Sub ServerErrorIsReportedAsInterruptedAndNothingRuns()
+        ' A download server that finds the file (HEAD) but fails to send it (GET answers 500).
+        Dim server As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        server.Start()
+        Dim answering As New Threading.Thread(Sub()
+                                                 Try
+                                                     Do
+                                                         Using connection As Net.Sockets.TcpClient = server.AcceptTcpClient(), reader As New StreamReader(connection.GetStream())
+                                                             Dim status As String = If(reader.ReadLine().StartsWith("HEAD"), "200 OK", "500 Internal Server Error")
+                                                             While reader.ReadLine() <> ""
+                                                             End While
+                                                             Dim reply As Byte() = Text.Encoding.ASCII.GetBytes("HTTP/1.1 " & status & vbCrLf & "Content-Length: 0" & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
+                                                             connection.GetStream().Write(reply, 0, reply.Length)
+                                                         End Using
+                                                     Loop
+                                                 Catch ex As Net.Sockets.SocketException
+                                                 End Try
+                                             End Sub) With {.IsBackground = True}
+        answering.Start()
+        Dim proxy As Net.IWebProxy = Net.WebRequest.DefaultWebProxy
+        Net.WebRequest.DefaultWebProxy = New Net.WebProxy("127.0.0.1", CType(server.LocalEndpoint, Net.IPEndPoint).Port)
+        Try
+            Dim local As String = Fresh("toadfree6.exe")
+            Dim downloader As AsyncDownloader = NewDownloader(Toad, local, True, autoRun:=True)
+            Dim start As Button = Find(Of Button)(downloader, "btnStartDownload")
+            Assert.Equal({"Download del file 'toadfree6.exe' interrotto."}, Run(Sub()
+                                                                                   start.PerformClick()
+                                                                                   WaitFor(Function() start.Enabled)
+                                                                               End Sub))
+            Assert.False(IO.File.Exists(local & ".ran.txt"))
+            downloader.Close()
+        Finally
+            Net.WebRequest.DefaultWebProxy = proxy
+            server.Stop()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ExistingFileGetsAFreeNameUnlessOverwrittenAndAFileInUseIsNotOverwritten()
         Dim local As String = Fresh("toadfree6.exe")
         Directory.CreateDirectory(Path.GetDirectoryName(local))

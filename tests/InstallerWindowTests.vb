@@ -91,10 +91,21 @@ Public Class InstallerWindowTests
     <Fact>
     Public Sub OkCreatesTheCrmCompany()
         DropIfExists("CRMPROVA")
+        ' The login mapped to the database is the one that Impostazioni.xml names (a new one: an
+        ' existing login keeps its password).
+        Dim login As String = "crm" & Guid.NewGuid().ToString("N")
+        Dim settings As New ClassAppSettings(ClassAppSettings.TipoFileSetting.AppSettingFile, "Impostazioni")
+        settings.SaveSetting("LoginSql", login)
         Dim form As frmSetupServer = ShownInstaller()
-        Assert.Equal({Done}, PressOk(form, crm:="CRMPROVA"))
+        Try
+            Assert.Equal({Done}, PressOk(form, crm:="CRMPROVA"))
+        Finally
+            settings.SaveSetting("LoginSql", "fennonor")
+        End Try
         Assert.Equal(DialogResult.OK, form.DialogResult)
         Assert.Equal("4", Scalar("CRMPROVA", "SELECT COUNT(*) FROM [TipiAttivita]"))
+        Dim message As String = ""
+        Assert.True(DBHelper.TestSQLConnection(Server, "CRMPROVA", DBHelper.autenticationTypes.sqlServer, login, "<SQL_LOGIN_PASSWORD>", message), message)
         form.Close()
     End Sub
 

@@ -217,8 +217,9 @@ Public Class AsyncDownloader
         If Not CheckRules() Then
             Return
         End If
-        Me.downloadState = downloadStates.nonDefinito
+        Me.downloadState = downloadStates.downloadInProgresso
 
+        If client IsNot Nothing Then client.Dispose()
         client = New WebClient
         client.Headers.Add(HttpRequestHeader.UserAgent, "Mozilla/5.0 (Windows NT 10.0; Win64; x64; rv:90.0) Gecko/20100101 Firefox/90.0")
 
@@ -261,6 +262,7 @@ Public Class AsyncDownloader
 
     End Sub
     Private Sub client_DownloadCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+        If e.Error IsNot Nothing Then Me.downloadState = downloadStates.downloadBloccato
 
         If Me.downloadState <> downloadStates.downloadBloccato Then
 

@@ -226,6 +226,7 @@ Public Class DBHelper
                 End Try
             End If
         Loop Until sLine Is Nothing
+        sr.Close()
         If showReport Then swLogOperazioni.Close()
         swLogErrori.Close()
         If countCmdInError > 0 Then Process.Start("notepad.exe", ".\LogErroriEsecuzioneScript.txt")
@@ -291,6 +292,7 @@ Public Class DBHelper
                     End Try
                 End If
             Loop Until sLine Is Nothing
+            sr.Close()
             If showReport Then swLogOperazioni.Close()
             swLogErrori.Close()
             If countCmdInError > 0 Then Process.Start("notepad.exe", ".\LogErroriEsecuzioneScript.txt")
@@ -362,6 +364,7 @@ Public Class DBHelper
                 End If
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Information, "Metodo DBHelper.GetDatabasesList")
+                Exit Do
             End Try
 
         Loop
@@ -380,18 +383,18 @@ Public Class DBHelper
         'Test se il server sia attivo e user e password siano corretti
         Dim connectionString As String = GetConnectionString(serverName, databaseName, CType(autenticationType, autenticationTypes), userName, password)
         Try
-            CursoreDefault()
-            Dim dbCon As New SqlConnection(connectionString)
+            Using dbCon As New SqlConnection(connectionString)
             dbCon.Open()
 
             Dim sqlstm = "SELECT * from sys.Tables"
             Dim dbCmd As New SqlCommand(sqlstm, dbCon)
             dbCmd.ExecuteNonQuery()
+            CursoreDefault()
 
             connectionMessage = "Connessione eseguita con successo."
             If Not silent Then MessageBox.Show(connectionMessage, "Test di connessione", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
-            dbCon.Dispose()
+            End Using
             Return True
         Catch ex As Exception
             CursoreDefault()

@@ -50,7 +50,7 @@ Public Class DBMakeHelper
         DBHelper.SetInitCatalogInConnectionString(_connectionString, _DataBaseName)
         result1 = DBHelper.ExecuteScriptStepByStep(_connectionString, ".\ScriptCreaOggettiCoge.sql")
         result2 = DBHelper.ExecuteScriptStepByStepSingleConnection(_connectionString, ".\ScriptInserisciDatiBaseCoge.sql")
-        DBHelper.MapLoginToDatabaseUser(_connectionString, "fennonor", "<SQL_LOGIN_PASSWORD>")
+        DBHelper.MapLoginToDatabaseUser(_connectionString, impostazioni.GetSetting("LoginSql"), impostazioni.GetSetting("PasswordLoginSql"))
         ' And evaluates both results; both scripts have already run.
         If (result1 And result2) Then
             Beep()
@@ -64,12 +64,15 @@ Public Class DBMakeHelper
         DBHelper.SetInitCatalogInConnectionString(_connectionString, _DataBaseName)
         result1 = DBHelper.ExecuteScriptStepByStep(_connectionString, ".\ScriptCreaOggettiCRM.sql")
         result2 = DBHelper.ExecuteScriptStepByStepSingleConnection(_connectionString, ".\ScriptInserisciDatiBaseCRM.sql")
-        DBHelper.MapLoginToDatabaseUser(_connectionString, "fennonor", "<SQL_LOGIN_PASSWORD>")
+        DBHelper.MapLoginToDatabaseUser(_connectionString, impostazioni.GetSetting("LoginSql"), impostazioni.GetSetting("PasswordLoginSql"))
         If (result1 And result2) Then
             Beep()
             MsgBox("Creazione azienda completata senza errori.", MsgBoxStyle.Information, "Metodo MakeDatabaseAndPutDataCRM()")
         End If
     End Sub
+
+    ' The SQL login that the company database is mapped to is read from Impostazioni.xml beside the exe.
+    Dim impostazioni As New ClassAppSettings(ClassAppSettings.TipoFileSetting.AppSettingFile, "Impostazioni")
 
     Dim _DataBaseName As String = ""
     Public Property DataBaseName As String

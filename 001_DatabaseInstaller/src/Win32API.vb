@@ -5,7 +5,7 @@ Public Class Win32API
     <DllImport("shell32.dll", EntryPoint:="FindExecutable")>
     Public Shared Function FindExecutableA(ByVal lpFile As String,
                                            ByVal lpDirectory As String,
-                                           ByVal lpResult As System.Text.StringBuilder) As Long
+                                           ByVal lpResult As System.Text.StringBuilder) As IntPtr
     End Function
 
     ''' <summary>

@@ -108,7 +108,7 @@ Public Class frmSetupServer
                        & " /AddCurrentUserAsSqlAdmin /skiprules=RebootRequiredCheck")
                         End If
                     Else
-                        Dim cartellaDecompressione As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) & "\Temp\SqlExpressSetup"
+                        Dim cartellaDecompressione As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & "\Temp\SqlExpressSetup"
                         Dim setupOrigin As String = cartellaDecompressione & "\Setup.exe"
                         If System.IO.File.Exists(setupOrigin) Then IO.File.Delete(setupOrigin)
                         lblStato.Text = "Attendere: decompressione di SQLEXPRESS in corso ..."
@@ -117,6 +117,7 @@ Public Class frmSetupServer
                         Do While Not myProcess.WaitForExit(1000)
                             myProcess.Refresh()
                         Loop
+                        myProcess.Dispose()
                         lblStato.Text = "Attendere: installazione di SQLEXPRESS in corso ..."
                         lblStato.Parent.Update()
                         Dim osArchitecture_needForEndOS2 As String = getWMIInfo("OSArchitecture", "Win32_OperatingSystem").ToUpper()
@@ -174,6 +175,7 @@ Public Class frmSetupServer
                                 InstallationResult = SetupResult.NotCompleted
                         End Select
                     End If
+                    myProcess.Dispose()
                 Else
                     chkSetupExists.Checked = False
                     chkSetupExists.Enabled = False
@@ -223,7 +225,7 @@ Public Class frmSetupServer
 
             Dim ConnectionString As String = DBHelper.GetConnectionString(serverName, "master", DBHelper.autenticationTypes.windows, "", "")
             If DBHelper.ExistsDatabase(ConnectionString, "DIMARCHI") = False Then
-                Dim frmShow As New frmShowMakeDB
+                Using frmShow As New frmShowMakeDB
                 frmShow.Show()
 
                 frmShow.lblMessaggio.Text = "Creazione database azienda 'DIMARCHI' in corso ...."
@@ -241,7 +243,7 @@ Public Class frmSetupServer
                 objDBMake.MakeDatabaseObjectsAndPutDataCOGE(ConnectionString)
                 objDBMake = Nothing
                 frmShow.Close()
-                frmShow = Nothing
+                End Using
             Else
                 Beep()
                 MsgBox("Impossibile creare il database 'DIMARCHI' perchè è già esistente.", MsgBoxStyle.Information, "Metodo MakeDBDemo")
@@ -263,7 +265,7 @@ Public Class frmSetupServer
 
             Dim ConnectionString As String = DBHelper.GetConnectionString(serverName, "master", DBHelper.autenticationTypes.windows, "", "")
             If DBHelper.ExistsDatabase(ConnectionString, nomeDatabase) = False Then
-                Dim frmShow As New frmShowMakeDB
+                Using frmShow As New frmShowMakeDB
                 frmShow.Show()
 
                 frmShow.lblMessaggio.Text = "Creazione database azienda '" & nomeDatabase & "' in corso ...."
@@ -281,7 +283,7 @@ Public Class frmSetupServer
                 objDBMake.MakeDatabaseObjectsAndPutDataCOGE(ConnectionString)
                 objDBMake = Nothing
                 frmShow.Close()
-                frmShow = Nothing
+                End Using
             Else
                 Beep()
                 MsgBox("Impossibile creare il database '" & nomeDatabase & "' perchè è già esistente.", MsgBoxStyle.Information, "Metodo MakeDBNuovaAziendaCOGE")
@@ -303,7 +305,7 @@ Public Class frmSetupServer
 
             Dim ConnectionString As String = DBHelper.GetConnectionString(serverName, "master", DBHelper.autenticationTypes.windows, "", "")
             If DBHelper.ExistsDatabase(ConnectionString, nomeDatabase) = False Then
-                Dim frmShow As New frmShowMakeDB
+                Using frmShow As New frmShowMakeDB
                 frmShow.Show()
                 frmShow.lblMessaggio.Text = "Creazione database azienda '" & nomeDatabase & "' in corso ...."
                 frmShow.lblMessaggio.Parent.Update()
@@ -320,7 +322,7 @@ Public Class frmSetupServer
                 objDBMake.MakeDatabaseObjectsAndPutDataCRM(ConnectionString)
                 objDBMake = Nothing
                 frmShow.Close()
-                frmShow = Nothing
+                End Using
             Else
                 Beep()
                 MsgBox("Impossibile creare il database '" & nomeDatabase & "' perchè è già esistente.", MsgBoxStyle.Information, "Metodo MakeDBNuovaAziendaCRM")
