@@ -199,6 +199,7 @@ Public Class frmSetupServer
             Do While Not myProcessDBConfigurator.WaitForExit(1000)
                 myProcessDBConfigurator.Refresh()
             Loop
+            myProcessDBConfigurator.Dispose()
         End If
 
         If cbCreaNuovaAziendaCOGE.Checked Then
