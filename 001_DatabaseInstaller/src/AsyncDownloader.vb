@@ -243,11 +243,11 @@ Public Class AsyncDownloader
         If Me.downloadState <> downloadStates.downloadBloccato Then Me.downloadState = downloadStates.downloadInProgresso
 
 
-        Dim bytesIn As Double = Double.Parse(e.BytesReceived.ToString())
-        Dim totalBytes As Double = Double.Parse(e.TotalBytesToReceive.ToString())
+        Dim bytesIn As Double = e.BytesReceived
+        Dim totalBytes As Double = e.TotalBytesToReceive
         If totalBytes <= 0 Then Return
         Dim percentage As Double = bytesIn / totalBytes * 100
-        Dim percentualeA As Integer = Integer.Parse(Math.Truncate(percentage))
+        Dim percentualeA As Integer = CInt(Math.Truncate(percentage))
 
         Dim pariDispari As Integer = percentualeA Mod 2
         Select Case pariDispari
@@ -319,7 +319,7 @@ Public Class AsyncDownloader
 
     Public Sub New(nomeFileRemoto As String,
                    nomeFileLocale As String,
-                   overrideFileLocale As String,
+                   overrideFileLocale As Boolean,
                    autoStart As Boolean,
                    autoRun As Boolean,
                    closeApplicationBeforeStart As Boolean,
