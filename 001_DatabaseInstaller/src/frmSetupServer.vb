@@ -70,24 +70,24 @@ Public Class frmSetupServer
                 lblStato.Parent.Update()
                 Dim myProcess As System.Diagnostics.Process = Nothing
                 Dim objResultDownload As AsyncDownloader.downloadStates = AsyncDownloader.downloadStates.nonDefinito
-                Dim urlFileRemotoRRonZip As String = ""
+                Dim urlFileRemotoZip As String = ""
                 Dim osArchitecture As String = getWMIInfo("OSArchitecture", "Win32_OperatingSystem").ToUpper()
                 If osArchitecture = "64 BIT" OrElse osArchitecture = "64-BIT" Then
-                    urlFileRemotoRRonZip = "http://www.downloads.example/download/SQLEXPR_x64_ITA.exe"
+                    urlFileRemotoZip = "http://www.downloads.example/download/SQLEXPR_x64_ITA.exe"
                 Else
-                    urlFileRemotoRRonZip = "http://www.downloads.example/download/SQLExpr32_x86_ita.exe"
+                    urlFileRemotoZip = "http://www.downloads.example/download/SQLExpr32_x86_ita.exe"
                 End If
 
-                Dim percorsoFileLocaleSetup As String = PathCombine(Application.StartupPath, "Temp\" & System.IO.Path.GetFileName(urlFileRemotoRRonZip))
+                Dim percorsoFileLocaleSetup As String = PathCombine(Application.StartupPath, "Temp\" & System.IO.Path.GetFileName(urlFileRemotoZip))
 
                 If chkSetupExists.Checked Then
                     If IO.File.Exists(percorsoFileLocaleSetup) Then
                         objResultDownload = AsyncDownloader.downloadStates.downloadCompletato
                     Else
-                        objResultDownload = DownloadAsyncrono(urlFileRemotoRRonZip, True, True, False, False, , , True, True)
+                        objResultDownload = DownloadAsyncrono(urlFileRemotoZip, True, True, False, False, , , True, True)
                     End If
                 Else
-                    objResultDownload = DownloadAsyncrono(urlFileRemotoRRonZip, True, True, False, False, , , True, True)
+                    objResultDownload = DownloadAsyncrono(urlFileRemotoZip, True, True, False, False, , , True, True)
                 End If
 
                 If objResultDownload = AsyncDownloader.downloadStates.downloadCompletato Then
@@ -97,8 +97,7 @@ Public Class frmSetupServer
                     If osVersion = "WinXP" OrElse osVersion = "Win2003" Then
                         lblStato.Text = "Attendere: installazione di SQLEXPRESS in corso ..."
                         lblStato.Parent.Update()
-                        Dim osArchitecture_needForEndOS As String = getWMIInfo("OSArchitecture", "Win32_OperatingSystem").ToUpper()
-                        If osArchitecture_needForEndOS = "64 BIT" OrElse osArchitecture_needForEndOS = "64-BIT" Then
+                        If osArchitecture = "64 BIT" OrElse osArchitecture = "64-BIT" Then
                             myProcess = System.Diagnostics.Process.Start(percorsoFileLocaleSetup, "/qs /hideconsole /action=Install /features=SQL " _
                        & "/instancename=SQLEXPRESS /enableranu=1 /sqlsvcaccount=" & Chr(34) & "NT Authority\Network Service" & Chr(34) _
                        & " /AddCurrentUserAsSqlAdmin /skiprules=RebootRequiredCheck")
@@ -120,8 +119,7 @@ Public Class frmSetupServer
                         myProcess.Dispose()
                         lblStato.Text = "Attendere: installazione di SQLEXPRESS in corso ..."
                         lblStato.Parent.Update()
-                        Dim osArchitecture_needForEndOS2 As String = getWMIInfo("OSArchitecture", "Win32_OperatingSystem").ToUpper()
-                        If osArchitecture_needForEndOS2 = "64 BIT" OrElse osArchitecture_needForEndOS2 = "64-BIT" Then
+                        If osArchitecture = "64 BIT" OrElse osArchitecture = "64-BIT" Then
                             myProcess = System.Diagnostics.Process.Start(setupOrigin, "/qs /hideconsole /action=Install /features=SQL " _
                         & "/instancename=SQLEXPRESS /enableranu=1 /sqlsvcaccount=" _
                         & Chr(34) & "NT Authority\Network Service" & Chr(34) _
