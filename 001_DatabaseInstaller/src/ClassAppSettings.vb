@@ -21,8 +21,8 @@ Public Class ClassAppSettings
     Dim named As String = "name"
     Dim desc As String = "description"
     Dim element As String = "opz"
-    Dim imp1 As String = "Configuration"
-    Dim imp2 As String = "Settings"
+    Dim rootElement As String = "Configuration"
+    Dim settingsElement As String = "Settings"
 
     Public Sub New(ConfigFileType As TipoFileSetting, nome_file As String)
 
@@ -71,16 +71,16 @@ Public Class ClassAppSettings
 
         'crea il file se non esiste 
         If Not File.Exists(_configFileName) Then
-            Dim stream001 As New StreamWriter(File.Open(_configFileName, FileMode.Create))
+            Dim writer As New StreamWriter(File.Open(_configFileName, FileMode.Create))
 
-            stream001.WriteLine("<?xml version=""1.0"" encoding=""utf-8""?>")
-            stream001.WriteLine("<" & imp1 & ">")
-            stream001.WriteLine("  <" & imp2 & ">")
-            stream001.WriteLine("    <!--This is the schema of the config-->")
-            stream001.WriteLine("    <!--   Example: <" & element & "" & named & "=""nameconfig"" " & desc & "=""process""/> -->")
-            stream001.WriteLine("  </" & imp2 & ">")
-            stream001.WriteLine("</" & imp1 & ">")
-            stream001.Close()
+            writer.WriteLine("<?xml version=""1.0"" encoding=""utf-8""?>")
+            writer.WriteLine("<" & rootElement & ">")
+            writer.WriteLine("  <" & settingsElement & ">")
+            writer.WriteLine("    <!--This is the schema of the config-->")
+            writer.WriteLine("    <!--   Example: <" & element & named & "=""nameconfig"" " & desc & "=""process""/> -->")
+            writer.WriteLine("  </" & settingsElement & ">")
+            writer.WriteLine("</" & rootElement & ">")
+            writer.Close()
         End If
 
     End Sub
@@ -92,9 +92,9 @@ Public Class ClassAppSettings
         If File.Exists(_configFileName) Then
 
             xmlDoc.Load(_configFileName)
-            node = xmlDoc.DocumentElement.SelectSingleNode("/" & imp1 & "/" & imp2 & "/" & element & "[@" & named & "=""" & name & """]")
+            node = xmlDoc.DocumentElement.SelectSingleNode("/" & rootElement & "/" & settingsElement & "/" & element & "[@" & named & "=""" & name & """]")
             If Not node Is Nothing Then
-                Return node.Attributes.GetNamedItem("" & desc & "").Value
+                Return node.Attributes.GetNamedItem(desc).Value
             Else
                 Return ""
             End If
@@ -114,7 +114,7 @@ Public Class ClassAppSettings
 
         xmlDoc.Load(_configFileName)
 
-        node = xmlDoc.DocumentElement.SelectSingleNode("/" & imp1 & "/" & imp2 & "/" & element & "[@" & desc & "=""" & name & """]")
+        node = xmlDoc.DocumentElement.SelectSingleNode("/" & rootElement & "/" & settingsElement & "/" & element & "[@" & desc & "=""" & name & """]")
 
         node = xmlDoc.CreateElement(element)
 
@@ -122,30 +122,30 @@ Public Class ClassAppSettings
         node.SetAttribute(desc, descr)
 
 
-        Dim imp3 As XmlNode = xmlDoc.DocumentElement.SelectSingleNode("/" & imp1 & "/" & imp2)
-        If imp3 IsNot Nothing Then
+        Dim settingsNode As XmlNode = xmlDoc.DocumentElement.SelectSingleNode("/" & rootElement & "/" & settingsElement)
+        If settingsNode IsNot Nothing Then
 
-            Dim NewImp3 As XmlNode = xmlDoc.DocumentElement.SelectSingleNode("/" & imp1 & "/" & imp2 & "/" & element & "[@" & named & "=""" & name & """]")
+            Dim existingNode As XmlNode = xmlDoc.DocumentElement.SelectSingleNode("/" & rootElement & "/" & settingsElement & "/" & element & "[@" & named & "=""" & name & """]")
 
-            If NewImp3 Is Nothing Then
+            If existingNode Is Nothing Then
 
-                imp3.AppendChild(node)
+                settingsNode.AppendChild(node)
 
             Else
 
-                imp3.ReplaceChild(node, NewImp3)
+                settingsNode.ReplaceChild(node, existingNode)
 
             End If
 
         Else
-            If imp3 Is Nothing Then
+            If settingsNode Is Nothing Then
 
                 Try
-                    imp3 = xmlDoc.DocumentElement.SelectSingleNode("/" & imp1 & "")
-                    imp3.AppendChild(xmlDoc.CreateElement(imp2))
-                    imp3 = xmlDoc.DocumentElement.SelectSingleNode("/" & imp1 & "/" & imp2)
+                    settingsNode = xmlDoc.DocumentElement.SelectSingleNode("/" & rootElement)
+                    settingsNode.AppendChild(xmlDoc.CreateElement(settingsElement))
+                    settingsNode = xmlDoc.DocumentElement.SelectSingleNode("/" & rootElement & "/" & settingsElement)
 
-                    imp3.AppendChild(node)
+                    settingsNode.AppendChild(node)
 
 
                 Catch ex As Exception
