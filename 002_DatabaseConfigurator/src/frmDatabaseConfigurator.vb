@@ -57,16 +57,16 @@ Public Class frmDatabaseConfigurator
         cmdRestartService_Click(cmdRestartService, Nothing)
     End Sub
     ''' <summary>
-    ''' The SMO login-mode enum is passed in as an Integer. Example: 2 gives "Mixed Mode"; any value
-    ''' outside 0 to 2 gives "Non definito".
+    ''' The SMO login-mode enum is passed in as an Integer. Example: Mixed gives "Mixed Mode"; any
+    ''' other value, such as Unknown, gives "Non definito".
     ''' </summary>
     Private Function GetDesAutenticazione(ByVal autenticazione As Integer) As String
         Select Case autenticazione
-            Case 0
+            Case ServerLoginMode.Normal
                 Return "Normale"
-            Case 1
+            Case ServerLoginMode.Integrated
                 Return "Integrated"
-            Case 2
+            Case ServerLoginMode.Mixed
                 Return "Mixed Mode"
             Case Else
                 Return "Non definito"
