@@ -203,8 +203,8 @@ Public Class DBHelper
                 End If
                 Try
                     Dim result As ResultExecuteSQL
-                    Dim tempStm As String = sb.ToString()
-                    Dim sqlStm As String = tempStm
+                    Dim batchStm As String = sb.ToString()
+                    Dim sqlStm As String = batchStm
                     If previousIdentityInsertStatement <> "" And sqlStm <> "" Then
                         sqlStm = previousIdentityInsertStatement & vbCrLf & sqlStm
                     End If
@@ -212,7 +212,7 @@ Public Class DBHelper
 
                     ' Worked out from the batch text without the prepended line, and even when the
                     ' batch failed. A batch with no SET IDENTITY_INSERT keeps the previous one.
-                    previousIdentityInsertStatement = GetLastIdentityInsertStatement(tempStm, previousIdentityInsertStatement)
+                    previousIdentityInsertStatement = GetLastIdentityInsertStatement(batchStm, previousIdentityInsertStatement)
 
                     If result.hasError Then
                         swLogErrori.WriteLine("** ERRORE DURANTE L'ESECUZIONE DEL SEGUENTE BLOCCO DI COMANDI **" & vbCrLf & "MESSAGGIO DI ERRORE: " & result.errorMessage & sb.ToString & vbCrLf)
